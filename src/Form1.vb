@@ -223,7 +223,7 @@ Public Class Form1
         TSL_Status_Ustaw_Ikone(My.Resources.STOPY_16x16, False, False)
 #End Region
 #Region "Czyść dane"
-        GenerujDokumenty_RO._Dokumenty_HA = Nothing
+        GenerujDokumenty_RO._Dokumenty_HA = New Dokumenty_HA_Class
         TSL_Status_Ustaw_Ikone(My.Resources.STOPY_16x16, False, False)
 #End Region
         Try
@@ -313,7 +313,7 @@ Public Class Form1
 
                         For Each Xml_element As XmlElement In node
                             If Xml_element.Name.ToUpper = "DOKUMENT".ToUpper Then
-                                Dokument = Nothing
+                                Dokument = New Dokument_HA_Class
 
                                 For Each Xml_s In Xml_element
                                     If Xml_s.Name.ToUpper = "NAGLOWEK".ToUpper Then
@@ -377,7 +377,7 @@ Public Class Form1
                                                 For Each Xml_s_1 As XmlElement In Xml_param
                                                     Select Case Xml_s_1.Name.ToUpper
                                                         Case "NAZWA".ToUpper
-                                                            Dokument.Platnik.Nazwa = Xml_s_1.InnerText.Trim
+                                                            Dokument.Platnik.Nazwa1 = Xml_s_1.InnerText.Trim
                                                         Case "ADRES".ToUpper
                                                             For Each Xml_s_2_Adres As XmlElement In Xml_s_1
                                                                 Select Case Xml_s_2_Adres.Name.ToUpper
