@@ -71,13 +71,13 @@ Public Module JK_Struktury
         ''' <summary>
         ''' "PL1234567890" gives NipKraj "PL" and Nip "1234567890".
         ''' </summary>
-        Public Sub NIP_rozbij_na_NIP_i_kraj(ByVal NIP As String)
+        Public Sub NIP_rozbij_na_NIP_i_kraj(ByVal Tekst As String)
             Dim i As Integer = 0
-            Do While i < NIP.Length AndAlso Char.IsLetter(NIP(i))
+            Do While i < Tekst.Length AndAlso Char.IsLetter(Tekst(i))
                 i += 1
             Loop
-            NipKraj = NIP.Substring(0, i).ToUpper
-            Nip = NIP.Substring(i)
+            NipKraj = Tekst.Substring(0, i).ToUpper
+            Nip = Tekst.Substring(i)
         End Sub
     End Class
 
