@@ -68,16 +68,17 @@ Public Module Pomoc
     End Function
 
     ''' <summary>
-    ''' Once the window Nazwa opens (a modal one blocks the test), Wypelnij may fill it, then its
-    ''' button Przycisk is clicked. Returns the window's buttons as they were.
+    ''' Each of the next Ile times the window Nazwa opens (a modal one blocks the test), Wypelnij
+    ''' may fill it, then its button Przycisk is clicked. Returns the windows' buttons.
     ''' </summary>
-    Public Function Odpowiedz(Nazwa As String, Przycisk As String, Optional Wypelnij As Action(Of Form) = Nothing) As List(Of String)
+    Public Function Odpowiedz(Nazwa As String, Przycisk As String, Optional Wypelnij As Action(Of Form) = Nothing, Optional Ile As Integer = 1) As List(Of String)
         Dim Przyciski As New List(Of String)
         Dim Zegar As New Timer With {.Interval = 100, .Enabled = True}
         AddHandler Zegar.Tick, Sub()
                                    Dim F As Form = Okno(Nazwa)
                                    If F Is Nothing Then Return
-                                   Zegar.Stop()
+                                   Ile -= 1
+                                   If Ile = 0 Then Zegar.Stop()
                                    If Wypelnij IsNot Nothing Then Wypelnij(F)
                                    Dim B As List(Of Button) = Wszystkie(F).OfType(Of Button).ToList
                                    Przyciski.AddRange(B.Select(Function(x) x.Text))

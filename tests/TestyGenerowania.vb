@@ -35,6 +35,18 @@ Public Class TestyGenerowania
     End Sub
 
     <Fact>
+    Public Sub Uszkodzony_plik_daje_False_i_komunikat_z_przyciskiem_Zamknij()
+        Dim Plik As String = Path.Combine(Folder, "zly.xml")
+        File.WriteAllText(Plik, "<DOKUMENTY><DOKUMENT><NAGLOWEK>")
+        Dim F As Form1 = Nowa_Form1()
+        ' Optima reports the error, then the reader reports the failed decoding.
+        Dim Przyciski As List(Of String) = Odpowiedz("JK_Komunikat", "Zamknij", Ile:=2)
+        Assert.False(Wywolaj(F, "Wczytaj_plik_XML_MilaFen_dekoduj_dane", Plik))
+        Assert.Equal({"Zamknij", "Zamknij"}, Przyciski)
+        Assert.Null(GenerujDokumenty_RO._Dokumenty_HA)
+    End Sub
+
+    <Fact>
     Public Sub Generowanie_zapisuje_dwa_dokumenty_RO()
         _Czy_Wersja_Demo = False
         Dim Dane As DataSet = Generuj(Nowa_Form1(), Zamowienie)
@@ -53,6 +65,37 @@ Public Class TestyGenerowania
         Assert.Equal({"1:KUBEK:2:SZT:12,3", "1:TALERZ:1,5:szt:20,5", "1:DESKA:3:LITR:0", "2:KUBEK:1:szt:12,3"},
                      Elementy.Select(Function(e) e("DokId") & ":" & e("TowarKod") & ":" & e("Ilosc") & ":" & e("JM") & ":" & e("CenaT")))
         Assert.Equal({"1:Aplikacja", "2:Aplikacja"}, Dane.Tables("Atrybuty").Select("Lp = 0", "DokId").Select(Function(a) a("DokId").ToString & ":" & a("Kod").ToString))
+    End Sub
+
+    <Fact>
+    Public Sub Wersja_demo_nie_zapisuje_niczego()
+        Dim Dane As DataSet = Generuj(Nowa_Form1(), Zamowienie)
+        Assert.Equal(0, Dane.Tables("Dokumenty").Rows.Count)
+        Dim Linia As ListViewItem = Statusy().Single
+        Assert.Equal({"Wersja DEMO NIE zapisuje dokumentów do Optimy!", "Red"}, {Linia.Text, Linia.ForeColor.Name})
+    End Sub
+
+    <Fact>
+    Public Sub Zamowienie_bez_towaru_nie_jest_zapisane()
+        _Czy_Wersja_Demo = False
+        Dim Plik As String = Path.Combine(Folder, "brak.xml")
+        File.WriteAllText(Plik, File.ReadAllText(Zamowienie).Replace("<KOD>DESKA</KOD>", "<KOD>BRAK</KOD>"))
+        Dim Dane As DataSet = Generuj(Nowa_Form1(), Plik)
+
+        Assert.Equal({"ZAM/8"}, Dane.Tables("Dokumenty").Rows.Cast(Of DataRow).Select(Function(d) d("NumerObcy")))
+        Assert.Contains(Statusy(), Function(l) l.Text = "Nie znaleziono towaru: BRAK (EAN: )" AndAlso l.ForeColor = Drawing.Color.Red)
+    End Sub
+
+    <Fact>
+    Public Sub Ponowny_import_tego_samego_pliku_nic_nie_dodaje()
+        _Czy_Wersja_Demo = False
+        Dim F As Form1 = Nowa_Form1()
+        Generuj(F, Zamowienie)
+        Dim Dane As DataSet = Generuj(F, Zamowienie)
+
+        Assert.Equal(2, Dane.Tables("Dokumenty").Rows.Count)
+        ' One red line for each entry dropped: ZAM/7 twice, ZAM/8 once.
+        Assert.Equal(3, Statusy().Where(Function(l) l.Text.StartsWith("Zamówienie ZAM/") AndAlso l.Text.EndsWith("jest już w Optimie (RO), pomijam.")).Count)
     End Sub
 
 End Class
