@@ -35,8 +35,8 @@ Public Module Module_Komunikat
                                    .ClientSize = New Size(420, 160), .StartPosition = FormStartPosition.CenterScreen, .FormBorderStyle = FormBorderStyle.FixedDialog}
         Dim Przyciski As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
         ' _PZM_Error_32x32 is the only icon.
-        Okno.Controls.Add(New Label With {.Text = Tekst, .Dock = DockStyle.Fill, .Image = SystemIcons.Error.ToBitmap,
-                                          .ImageAlign = ContentAlignment.MiddleLeft, .TextAlign = ContentAlignment.MiddleLeft, .Padding = New Padding(48, 0, 8, 0)})
+        Okno.Controls.Add(New Label With {.Text = Tekst, .Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleLeft, .Padding = New Padding(0, 0, 8, 0)})
+        Okno.Controls.Add(New PictureBox With {.Image = SystemIcons.Error.ToBitmap, .Dock = DockStyle.Left, .Width = 56, .SizeMode = PictureBoxSizeMode.CenterImage})
         Okno.Controls.Add(Przyciski)
 
         For Each P In {(Przycisk1_Tekst, Przycisk1_Ikona, Przycisk1_Wynik), (Przycisk2_Tekst, Przycisk2_Ikona, Przycisk2_Wynik), (Przycisk3_Tekst, Przycisk3_Ikona, DialogResult.Cancel)}
