@@ -1,5 +1,3 @@
-Imports Microsoft.Win32
-
 ''' <summary>
 ''' The program's settings: the list of registered parameters (shown in the options panel) and
 ''' their values in the registry key Software\JK\&lt;program name&gt;.

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>
 ''' The start: Form1 connects to the company and binds the automat; a wrong company brings the
 ''' login window.

@@ -1,7 +1,6 @@
 ' A STAND-IN for the ERP's COM API (namespace CDNBase), not the ERP: the ERP cannot run here.
 ' A company is the DataSet file Optima\<Firma>.xml beside the running program (its schema types
 ' the columns for the filters); a session works on its own copy and Save writes it back.
-Imports System.IO
 
 Namespace CDNBase
 
