@@ -565,6 +565,7 @@ Public Class Form1
     End Sub
 
     Private Sub NotifyIcon1_MouseDoubleClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
+        Me.Activate()
         Me.WindowState = FormWindowState.Normal
     End Sub
 
