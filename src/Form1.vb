@@ -567,6 +567,7 @@ Public Class Form1
     Private Sub NotifyIcon1_MouseDoubleClick(sender As Object, e As System.Windows.Forms.MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
         Me.Activate()
         Me.WindowState = FormWindowState.Normal
+        Me.ShowInTaskbar = True
     End Sub
 
     Private Sub Button_Eksportuj_Click(sender As System.Object,

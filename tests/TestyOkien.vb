@@ -75,7 +75,7 @@ Public Class TestyOkien
         Assert.True(Czekaj(Function() Not F.ShowInTaskbar, 5))
         Wywolaj(F, "NotifyIcon1_MouseDoubleClick", F.NotifyIcon1, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
         ' Mono may report Normal while the window stays iconic; only a restored window becomes the active one.
-        Assert.True(Czekaj(Function() Form.ActiveForm Is F, 5) AndAlso F.Visible AndAlso F.WindowState = FormWindowState.Normal)
+        Assert.True(Czekaj(Function() Form.ActiveForm Is F, 5) AndAlso F.Visible AndAlso F.WindowState = FormWindowState.Normal AndAlso F.ShowInTaskbar)
     End Sub
 
 End Class
