@@ -233,7 +233,8 @@ Module GenerujDokumenty_RO
                         Faktura.DataSprzedazy = _Dokument_HA.Data_Operacji
                         ' The validity date is the issue date plus the configured days. With the
                         ' default of 10, an order issued on day 1 is valid to day 11.
-                        Faktura.DataWys = _Dokument_HA.Data_Wystawienia.AddDays(_Ważnosc_rezerwacji_TrN_w_dniach)
+                        Faktura.DataWys = _Dokument_HA.Data_Wystawienia
+                        Faktura.Termin = _Dokument_HA.Data_Wystawienia.AddDays(_Ważnosc_rezerwacji_TrN_w_dniach)
 
 
                         ' Concat turns a Nothing NIP into "". Such a payer falls through to the

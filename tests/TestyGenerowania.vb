@@ -57,6 +57,8 @@ Public Class TestyGenerowania
                      {Dok(0)("NumerPelny"), Dok(0)("NumerObcy"), Dok(0)("PodmiotKod"), Dok(0)("OdbiorcaKod"), Dok(0)("WalutaSymbol"), Dok(0)("FormaPlatnosciNazwa"), Dok(0)("Bufor").ToString})
         Assert.Equal({"RO/2/2026", "ZAM/8", "123456789", "PLN", "przelew", "10"},
                      {Dok(1)("NumerPelny"), Dok(1)("NumerObcy"), Dok(1)("PodmiotKod"), Dok(1)("WalutaSymbol"), Dok(1)("FormaPlatnosciNazwa"), Dok(1)("Export").ToString})
+        ' Issued on the file's date, valid for the default 10 days.
+        Assert.Equal({#12/1/2026#, #12/11/2026#}, {Dok(0)("DataWys"), Dok(0)("Termin")})
 
         Dim Nowy As DataRow = Dane.Tables("Kontrahenci").Select("Knt_Kod = '123456789'").Single
         Assert.Equal({"DE", "Müller GmbH", "Berlin", "10"}, {Nowy("NipKraj"), Nowy("Nazwa1"), Nowy("Adres_Miasto"), Nowy("Export").ToString})

@@ -82,6 +82,7 @@ Namespace CDNHlmn
         Public Property Bufor As Integer
         Public Property DataSprzedazy As Date
         Public Property DataWys As Date
+        Public Property Termin As Date
         Public Property PodmiotKod As String
         Public Property PodNazwa1 As String
         Public Property PodNazwa2 As String
