@@ -644,14 +644,14 @@ Public Class Form1
                 myWebClient.Credentials = New NetworkCredential(FTP_user_name, FTP_password)
                 Plik_Odczytany_bytes = myWebClient.DownloadData(JK_LastChar(FTP_address, "/") & File_name)
 
-                ' The download is decoded as UTF-8. It is saved as UTF-8 without a byte-order
-                ' mark, overwriting any local file with the same name.
+                ' The download is decoded as UTF-8. It is saved as UTF-8 with a byte-order mark,
+                ' which the reader honours, overwriting any local file with the same name.
                 Tekst = Encoding.UTF8.GetString(Plik_Odczytany_bytes, 0, Plik_Odczytany_bytes.Length)
 
                 ' Empty downloads are neither saved nor renamed, so they are listed again on the
                 ' next run.
                 If Not Tekst.Trim = "" Then
-                    Dim objUTF8 As New UTF8Encoding()
+                    Dim objUTF8 As New UTF8Encoding(True)
                     Dim sw As New StreamWriter(Katalog_plikow_na_dysku & File_name, False, objUTF8)
 
                     Tekst = JK_Konwertuj_Tekst_WIN_UTF8(Tekst)
@@ -677,6 +677,7 @@ Public Class Form1
                             ' archive folder must exist there.
                             FTP_rename_file_request.RenameTo = "./" & Folder_plikow_zimportowanych & File_name
                             Dim response As FtpWebResponse = FTP_rename_file_request.GetResponse()
+                            response.Close()
                             oo()
                         Else
                             oo()
@@ -724,12 +725,14 @@ Public Class Form1
                 For Each FileI As String In File_List_To_Delete
                     Dim m1 As Match = rr.Match(FileI)
                     Dim dt As Date
-                    ' When a time is shown the year is left out, so Date.Parse uses the current
-                    ' year. The time of day is dropped and the date is taken at midnight.
+                    ' When a time is shown the year is left out, so ParseExact uses the current
+                    ' year, or the year before for a date that would lie ahead. The time of day is
+                    ' dropped and the date is taken at midnight. The month names are English.
                     If m1.Groups(3).Value.Contains(":") Then
-                        dt = Date.Parse(m1.Groups(2).Value.Trim & " " & m1.Groups(1).Value.Trim)
+                        dt = Date.ParseExact(m1.Groups(2).Value.Trim & " " & m1.Groups(1).Value.Trim, "d MMM", Globalization.CultureInfo.InvariantCulture)
+                        If dt > Now.AddDays(1) Then dt = dt.AddYears(-1)
                     Else
-                        dt = Date.Parse(m1.Groups(2).Value.Trim & " " & m1.Groups(1).Value.Trim & " " & m1.Groups(3).Value.Trim)
+                        dt = Date.ParseExact(m1.Groups(2).Value.Trim & " " & m1.Groups(1).Value.Trim & " " & m1.Groups(3).Value.Trim, "d MMM yyyy", Globalization.CultureInfo.InvariantCulture)
                     End If
 
                     ' With "3" selected, files dated before now minus 3 days are deleted.
@@ -740,6 +743,7 @@ Public Class Form1
                         FTP_delete_file_request.Method = "DELE"
                         FTP_delete_file_request.Credentials = New NetworkCredential(FTP_user_name, FTP_password)
                         Dim response As FtpWebResponse = FTP_delete_file_request.GetResponse()
+                        response.Close()
                         oo()
                     End If
                 Next

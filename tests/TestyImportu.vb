@@ -76,6 +76,8 @@ Public Class TestyImportu
             Assert.Equal({"a.xml", "b.xml", "dzisiejszy.xml"}, Directory.GetFiles(Archiwum).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
             Assert.Empty(Directory.GetFiles(Serwer_Folder))
             Assert.Equal({"a.xml", "b.xml"}, Directory.GetFiles(Lokalny).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+            ' With a byte-order mark, so the reader takes it as UTF-8 whatever the system code page.
+            Assert.Equal(Text.Encoding.UTF8.GetPreamble, File.ReadAllBytes(Path.Combine(Lokalny, "a.xml")).Take(3))
             Assert.Equal(4, Firma().Tables("Dokumenty").Rows.Count)
         Finally
             Serwer.Kill()
