@@ -126,6 +126,8 @@ Public Class Form1
             GroupBox3.Enabled = True
         Catch ex As Exception
             LOG_Zapisz_do_LOGu("Błąd! (Button_Zapisz_Click) => " & ex.Message, "", "Ścieżka do plików LOG")
+            JK_Powiedz(False)
+            GroupBox3.Enabled = True
         End Try
         ' Runs after both success and an exception. The same loaded data cannot be generated twice
         ' without reading the file again.
@@ -753,6 +755,8 @@ Public Class Form1
         Catch ex As Exception
             ' Any error, including on one file, ends the whole run. Remaining files wait for the
             ' next run.
+            JK_Powiedz(False)
+            GroupBox3.Enabled = True
             oo()
         End Try
 
@@ -831,6 +835,8 @@ Public Class Form1
             Next
 
         Catch ex As Exception
+            JK_Powiedz(False)
+            GroupBox3.Enabled = True
             oo()
         End Try
 
