@@ -122,12 +122,12 @@ Module GenerujDokumenty_RO
             If JK_CDN_Logowanie_OPT("KB;HA", Nothing, New CDNBase.ApplicationClass, JK_OPT_Login, False, Nothing, False) Then
 
                 Dim Nr_Pelny_HA_Poprzedni As String = ""
-                Dim _Czy_Pierwsze_faktury_do_dokumentu As Boolean = True
+                Dim _Czy_Dodano_wszystkie_pozycje As Boolean = True
 
-                Dim _Czy_Zapisywac_dokument_do_Optimy As Boolean = False
+                Dim _Czy_Zapisywac_dokument_do_Bufora As Boolean = False
 
 
-                Dim _Kod_Odbiorcy_takiego_samego_jak_Platnik As String = ""
+                Dim _Kod_kontrahenta_jednorazowego As String = ""
 
                 Dim _Ważnosc_rezerwacji_TrN_w_dniach As Integer = 0
 
@@ -139,12 +139,12 @@ Module GenerujDokumenty_RO
 
                 Dim _Kod_atrybutu_z_nazwa_aplikacji_importujacej As String = ""
 
-                Dim _Czy_pisac_dane_madce_z_Optimy_Platnik As Boolean = False
-                Dim _Czy_pisac_dane_madce_z_Optimy_Odbiorca As Boolean = False
+                Dim _Czy_nadpisywac_dane_z_Optimy_Platnik As Boolean = False
+                Dim _Czy_nadpisywac_dane_z_Optimy_Odbiorca As Boolean = False
 
-                _Czy_Zapisywac_dokument_do_Optimy = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_Zapisywac_dokument_do_Bufora = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
-                _Kod_Odbiorcy_takiego_samego_jak_Platnik = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod kontrahenta jednorazowego", False).ToString.Trim
+                _Kod_kontrahenta_jednorazowego = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod kontrahenta jednorazowego", False).ToString.Trim
                 Dim Dopisuj_atrybuty_dokumentu_wiele_jezeli_wartosc_dlugosc_1024_HA As Boolean = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
                 Dim Dopisuj_atrybuty_pozycji_wiele_jezeli_wartosc_dlugosc_100_TwMem As Boolean = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów pozycji jeżeli wartość jest dłuższa niż 100 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
@@ -159,8 +159,8 @@ Module GenerujDokumenty_RO
 
                 _Kod_atrybutu_z_nazwa_aplikacji_importujacej = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod atrybutu z nazwą aplikacji importującej", False).ToString.Trim
 
-                _Czy_pisac_dane_madce_z_Optimy_Platnik = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Płatnika z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
-                _Czy_pisac_dane_madce_z_Optimy_Odbiorca = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Odbiorcy z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_nadpisywac_dane_z_Optimy_Platnik = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Płatnika z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_nadpisywac_dane_z_Optimy_Odbiorca = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Odbiorcy z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
 
                 ' This session only serves the payer lookups made before the loop. It is set back
@@ -185,14 +185,14 @@ Module GenerujDokumenty_RO
                     ' again later, after other numbers, produces a second document.
                     If Nr_Pelny_HA_Poprzedni <> _Dokument_HA.NumerPelny Then
                         ' The previous document is saved only if every item batch added to it
-                        ' succeeded. Otherwise its session is replaced at 188 without saving.
-                        If (Not IsNothing(JK_OPT_Sesja)) And _Czy_Pierwsze_faktury_do_dokumentu = True Then
+                        ' succeeded. Otherwise its session is replaced below without saving.
+                        If (Not IsNothing(JK_OPT_Sesja)) And _Czy_Dodano_wszystkie_pozycje = True Then
                             Call Form_Status_Dodaj_Opis("Zapisuję dokument do bazy...")
                             Call Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.Zapisz_do_Optimy_24x24, "Zapisuję dokument do bazy...")
                             Application.DoEvents()
 
                             ' Bufor is 1 when the "save to buffer" option is Tak, and 0 otherwise.
-                            Faktura.Bufor = CInt(IIf(_Czy_Zapisywac_dokument_do_Optimy = True, 1, 0))
+                            Faktura.Bufor = CInt(IIf(_Czy_Zapisywac_dokument_do_Bufora = True, 1, 0))
                             Call Zapis_Sesji()
                             Call Form_Status_Dodaj_Opis("#NZapisano dokument: " & Faktura.NumerPelny)
                             Call Form_Pusta_Module.TSL_Status_Ustaw_IkoneTekst(Forma_Wolajaca, My.Resources.Resources.ZAPISZ_OK, "Zapisano dokument: " & Faktura.NumerPelny)
@@ -200,7 +200,7 @@ Module GenerujDokumenty_RO
 
                         End If
 
-                        _Czy_Pierwsze_faktury_do_dokumentu = True
+                        _Czy_Dodano_wszystkie_pozycje = True
 
                         Call JK_Redukuj_Pamiec()
 
@@ -279,13 +279,13 @@ Module GenerujDokumenty_RO
                             End Try
 
                         Else
-                            KontrahentPlatnik = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_Odbiorcy_takiego_samego_jak_Platnik, "'", "''") & "' "), CDNHeal.IKontrahent)
+                            KontrahentPlatnik = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_kontrahenta_jednorazowego, "'", "''") & "' "), CDNHeal.IKontrahent)
                             Faktura.Podmiot = KontrahentPlatnik
                         End If
 
                         ' Copies the payer data from the file only when the option is Tak. The
                         ' default Nie keeps the data from Optima.
-                        If _Czy_pisac_dane_madce_z_Optimy_Platnik = True Then
+                        If _Czy_nadpisywac_dane_z_Optimy_Platnik = True Then
 
                             Faktura.PodNazwa1 = _Dokument_HA.Platnik.Nazwa1
                             Faktura.PodNazwa2 = _Dokument_HA.Platnik.Nazwa2
@@ -310,7 +310,7 @@ Module GenerujDokumenty_RO
 
                             Catch ex As Exception
 
-                                KontrahentOdbiorca = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_Odbiorcy_takiego_samego_jak_Platnik, "'", "''") & "' "), CDNHeal.IKontrahent)
+                                KontrahentOdbiorca = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_kontrahenta_jednorazowego, "'", "''") & "' "), CDNHeal.IKontrahent)
                                 Faktura.Odbiorca = KontrahentOdbiorca
                             End Try
 
@@ -320,7 +320,7 @@ Module GenerujDokumenty_RO
                             ' A recipient without a NIP counts as the payer only when Nazwa1
                             ' matches exactly, case included.
                             If _Dokument_HA.Platnik.Nazwa1 <> _Dokument_HA.Odbiorca.Nazwa1 Then
-                                KontrahentOdbiorca = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_Odbiorcy_takiego_samego_jak_Platnik, "'", "''") & "' "), CDNHeal.IKontrahent)
+                                KontrahentOdbiorca = CType(Kontrahenci(" Knt_Kod = '" & Replace(_Kod_kontrahenta_jednorazowego, "'", "''") & "' "), CDNHeal.IKontrahent)
                             Else
                                 KontrahentOdbiorca = KontrahentPlatnik
                             End If
@@ -329,7 +329,7 @@ Module GenerujDokumenty_RO
 
                         End If
 
-                        If _Czy_pisac_dane_madce_z_Optimy_Odbiorca = True Then
+                        If _Czy_nadpisywac_dane_z_Optimy_Odbiorca = True Then
 
                             Faktura.OdbNazwa1 = _Dokument_HA.Odbiorca.Nazwa1
                             Faktura.OdbNazwa2 = _Dokument_HA.Odbiorca.Nazwa2
@@ -410,15 +410,15 @@ Module GenerujDokumenty_RO
 
                     ' One failed item batch marks the whole document as not to be saved. The flag
                     ' is reset only when the order number changes.
-                    If _Czy_Dodano_Pozycje = False Then _Czy_Pierwsze_faktury_do_dokumentu = False
+                    If _Czy_Dodano_Pozycje = False Then _Czy_Dodano_wszystkie_pozycje = False
 
                 Next
 
                 ' Saves the last document, because the loop saves only when the order number
                 ' changes. With an empty list the session is Nothing and nothing is saved.
-                If Not IsNothing(JK_OPT_Sesja) And _Czy_Pierwsze_faktury_do_dokumentu = True Then
+                If Not IsNothing(JK_OPT_Sesja) And _Czy_Dodano_wszystkie_pozycje = True Then
                     Call Form_Status_Dodaj_Opis("Zapisuję dokument do bazy...")
-                    Faktura.Bufor = CInt(IIf(_Czy_Zapisywac_dokument_do_Optimy = True, 1, 0))
+                    Faktura.Bufor = CInt(IIf(_Czy_Zapisywac_dokument_do_Bufora = True, 1, 0))
                     Call Zapis_Sesji()
                     Call Form_Status_Dodaj_Opis("#NZapisano dokument " & Faktura.NumerPelny)
                 End If
