@@ -341,7 +341,7 @@ Public Class Form1
                                                         Case "TERMIN".ToUpper
                                                             Dokument.Termin = CType(Xml_s_1.InnerText.Trim, Date)
                                                         Case "FORMA".ToUpper
-                                                            Dokument.FormaPlat = (Xml_s_1.InnerText.Trim)
+                                                            Dokument.FormaPlat = Xml_s_1.InnerText.Trim
                                                         Case Else
                                                     End Select
                                                 Next
@@ -351,7 +351,7 @@ Public Class Form1
                                                 For Each Xml_s_1 As XmlElement In Xml_param
                                                     Select Case Xml_s_1.Name.ToUpper
                                                         Case "SYMBOL".ToUpper
-                                                            Dokument.Waluta = (Xml_s_1.InnerText.Trim)
+                                                            Dokument.Waluta = Xml_s_1.InnerText.Trim
                                                         Case Else
                                                     End Select
                                                 Next
@@ -365,11 +365,11 @@ Public Class Form1
                                                             ' "123.45" becomes "123,45". This assumes the
                                                             ' current culture uses a comma as the decimal
                                                             ' separator.
-                                                            Dokument.RazemNetto = CType((Xml_s_1.InnerText.Trim.Replace(".", ",")), Double)
+                                                            Dokument.RazemNetto = CType(Xml_s_1.InnerText.Trim.Replace(".", ","), Double)
                                                         Case "RAZEM_VAT".ToUpper
-                                                            Dokument.RazemVAT = CType((Xml_s_1.InnerText.Trim.Replace(".", ",")), Double)
+                                                            Dokument.RazemVAT = CType(Xml_s_1.InnerText.Trim.Replace(".", ","), Double)
                                                         Case "RAZEM_BRUTTO".ToUpper
-                                                            Dokument.RazemBrutto = CType((Xml_s_1.InnerText.Trim.Replace(".", ",")), Double)
+                                                            Dokument.RazemBrutto = CType(Xml_s_1.InnerText.Trim.Replace(".", ","), Double)
                                                         Case Else
                                                     End Select
                                                 Next
@@ -424,13 +424,13 @@ Public Class Form1
                                                             For Each Xml_p_1_t As XmlElement In Xml_p_1
                                                                 Select Case Xml_p_1_t.Name.ToUpper
                                                                     Case "KOD".ToUpper
-                                                                        _Pozycja_HA.KodTowaru = (Xml_p_1_t.InnerText.Trim)
+                                                                        _Pozycja_HA.KodTowaru = Xml_p_1_t.InnerText.Trim
                                                                     Case "NAZWA".ToUpper
-                                                                        _Pozycja_HA.Nazwa = (Xml_p_1_t.InnerText.Trim)
+                                                                        _Pozycja_HA.Nazwa = Xml_p_1_t.InnerText.Trim
                                                                     Case "EAN".ToUpper
-                                                                        _Pozycja_HA.EAN = (Xml_p_1_t.InnerText.Trim)
+                                                                        _Pozycja_HA.EAN = Xml_p_1_t.InnerText.Trim
                                                                     Case "OPIS".ToUpper
-                                                                        _Pozycja_HA.Opis = (Xml_p_1_t.InnerText.Trim)
+                                                                        _Pozycja_HA.Opis = Xml_p_1_t.InnerText.Trim
                                                                 End Select
                                                             Next
 
@@ -438,7 +438,7 @@ Public Class Form1
                                                             For Each Xml_p_1_Stawka As XmlElement In Xml_p_1
                                                                 Select Case Xml_p_1_Stawka.Name.ToUpper
                                                                     Case "STAWKA".ToUpper
-                                                                        _Pozycja_HA.StawkaVAT = CType((Xml_p_1_Stawka.InnerText.Trim.Replace(".", ",")), Double)
+                                                                        _Pozycja_HA.StawkaVAT = CType(Xml_p_1_Stawka.InnerText.Trim.Replace(".", ","), Double)
                                                                         ' The flag is derived from the rate just set, so
                                                                         ' these two lines must stay in this order.
                                                                         _Pozycja_HA.StawkaVAT_FLAGA = _Pozycja_HA.Sprawdz_Flage_VAT(_Pozycja_HA.StawkaVAT)
@@ -452,7 +452,7 @@ Public Class Form1
                                                                     Case "PO_RABACIE_PLN".ToUpper,
                                                                         "POCZATKOWA_WAL_CENNIKA".ToUpper
 
-                                                                        _Pozycja_HA.CenaT = CType((Xml_p_1_t.InnerText.Trim.Replace(".", ",")), Double)
+                                                                        _Pozycja_HA.CenaT = CType(Xml_p_1_t.InnerText.Trim.Replace(".", ","), Double)
                                                                     Case Else
                                                                 End Select
                                                             Next

@@ -142,11 +142,11 @@ Module GenerujDokumenty_RO
                 Dim _Czy_nadpisywac_dane_z_Optimy_Platnik As Boolean = False
                 Dim _Czy_nadpisywac_dane_z_Optimy_Odbiorca As Boolean = False
 
-                _Czy_Zapisywac_dokument_do_Bufora = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_Zapisywac_dokument_do_Bufora = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy zapisywać dokumenty do Bufora <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
                 _Kod_kontrahenta_jednorazowego = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod kontrahenta jednorazowego", False).ToString.Trim
-                Dim Dopisuj_atrybuty_dokumentu_wiele_jezeli_wartosc_dlugosc_1024_HA As Boolean = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
-                Dim Dopisuj_atrybuty_pozycji_wiele_jezeli_wartosc_dlugosc_100_TwMem As Boolean = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów pozycji jeżeli wartość jest dłuższa niż 100 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                Dim Dopisuj_atrybuty_dokumentu_wiele_jezeli_wartosc_dlugosc_1024_HA As Boolean = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów dokumentu jeżeli wartość jest dłuższa niż 1024 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                Dim Dopisuj_atrybuty_pozycji_wiele_jezeli_wartosc_dlugosc_100_TwMem As Boolean = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zakładaj wiele atrybutów pozycji jeżeli wartość jest dłuższa niż 100 znaków <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
                 ' CInt throws if the value is not a whole number. The outer Catch then stops the
                 ' import before any document is created.
@@ -154,13 +154,13 @@ Module GenerujDokumenty_RO
 
                 _Forma_platnosci_Domyslna = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Domyślna forma płatności", False).ToString.Trim
 
-                _Czy_kontrolowac_obecnosc_zamowienia_RO_wzgledem_CRM = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy kontrolować istnienie zamówienia (sprawdzenie: Nr.zamówienia) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_kontrolowac_obecnosc_zamowienia_RO_wzgledem_CRM = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy kontrolować istnienie zamówienia (sprawdzenie: Nr.zamówienia) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
                 _Symbol_Dokumentu_Importu_RO = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Symbol dokumentu RO", False).ToString.Trim.ToUpper
 
                 _Kod_atrybutu_z_nazwa_aplikacji_importujacej = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Kod atrybutu z nazwą aplikacji importującej", False).ToString.Trim
 
-                _Czy_nadpisywac_dane_z_Optimy_Platnik = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Płatnika z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
-                _Czy_nadpisywac_dane_z_Optimy_Odbiorca = CBool(JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Odbiorcy z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_nadpisywac_dane_z_Optimy_Platnik = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Płatnika z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+                _Czy_nadpisywac_dane_z_Optimy_Odbiorca = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Czy napisywać dane Odbiorcy z Optimy informacją z pliku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
 
                 ' This session only serves the payer lookups made before the loop. It is set back
