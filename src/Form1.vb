@@ -32,7 +32,6 @@ Public Class Form1
     ''' </summary>
     Public _load As Boolean = True
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
-#Region "56125"
         _Czy_Wersja_Demo = _Czy_Wersja_Demo
         Rejestr_Zapisz("Parametry2", JK_Kr(JK_Kr(Now.ToString & 12345, True, ""), True, ""), False)
         TSL_Status.Text = ""
@@ -47,7 +46,6 @@ Public Class Form1
         End If
 
         _load = False
-#End Region
     End Sub
 
     ' -------------------------------------------------------------------------------------------
@@ -113,7 +111,6 @@ Public Class Form1
     ''' </summary>
     Private Sub Button_Zapisz_Click(sender As System.Object, _
                                     e As System.EventArgs) Handles Button_Zapisz.Click
-#Region "56125"
         Try
             GroupBox3.Enabled = False
 
@@ -133,7 +130,6 @@ Public Class Form1
         ' without reading the file again.
         Button_Zapisz.Enabled = False
 
-#End Region
     End Sub
 #End Region
 
@@ -165,8 +161,6 @@ Public Class Form1
     ''' is returned.
     ''' </summary>
     Private Function Wczytaj_plik_XML_MilaFen_dekoduj_dane(ByVal Plik As String) As Boolean
-#Region "Stringi"
-#End Region
         Form_Status_Dodaj_Opis("Odczyt pliku: " & Plik & " ...", False, "", False, False)
 
         TSL_Status_Ustaw_IkoneTekst(Me, My.Resources.STOPY_16x16, "Odczyt pliku...", False, False)
@@ -289,11 +283,9 @@ Public Class Form1
     ''' </summary>
     Function Optima(ByVal dok As String, Optional ByVal Czy_Test As Boolean = False) As Boolean
 
-        Dim _Czy_Wszytano_pozycje As Boolean = False
+        Dim _Czy_Wczytano_pozycje As Boolean = False
 
-        Dim Dokument _
-            As Dokument_HA_Class
-        Dokument = Nothing
+        Dim Dokument As Dokument_HA_Class = Nothing
 
         Try
 #Region "Odczyt z pliku XML"
@@ -464,7 +456,7 @@ Public Class Form1
                                                 ' Every POZYCJA is added, even when none of its
                                                 ' child elements were recognised.
                                                 Dokument.DodajPozycje(_Pozycja_HA)
-                                                _Czy_Wszytano_pozycje = True
+                                                _Czy_Wczytano_pozycje = True
                                             End If
                                         Next
                                     End If
@@ -480,7 +472,7 @@ Public Class Form1
 
                 ' In test mode the result is True only if at least one line item was read anywhere
                 ' in the file. Otherwise any completed walk returns True.
-                Return IIf(Czy_Test, _Czy_Wszytano_pozycje, True)
+                Return IIf(Czy_Test, _Czy_Wczytano_pozycje, True)
 #End Region
             Catch ex As Exception
                 If Czy_Test = False Then
