@@ -231,9 +231,9 @@ Module GenerujDokumenty_RO
                         Nr_temp.DefinicjaDokumentu = CType(Definicja_dokumentu_RO, CDNHeal.DefinicjaDokumentu)
 
                         Faktura.DataSprzedazy = _Dokument_HA.Data_Operacji
+                        Faktura.DataWys = _Dokument_HA.Data_Wystawienia
                         ' The validity date is the issue date plus the configured days. With the
                         ' default of 10, an order issued on day 1 is valid to day 11.
-                        Faktura.DataWys = _Dokument_HA.Data_Wystawienia
                         Faktura.Termin = _Dokument_HA.Data_Wystawienia.AddDays(_Ważnosc_rezerwacji_TrN_w_dniach)
 
 
