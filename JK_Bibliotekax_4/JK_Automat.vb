@@ -37,6 +37,14 @@ Public Class JK_Automat
         If Zegar.Enabled Then Timer_Stop("automat zatrzymany") Else Timer_Start()
     End Sub
 
+    ''' <summary>
+    ''' The timer goes with the control, so a closed window runs no more imports.
+    ''' </summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then Zegar.Dispose()
+        MyBase.Dispose(disposing)
+    End Sub
+
     Private Sub Zegar_Tick(sender As Object, e As EventArgs) Handles Zegar.Tick
         Pozostalo -= 1
         Opis.Text = "następny import za " & Pozostalo & " s"

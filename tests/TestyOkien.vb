@@ -66,6 +66,11 @@ Public Class TestyOkien
 
         A.Timer_Start()
         Assert.True(Czekaj(Function() Ile = 2, 5))
+
+        ' A closed window's automat stops; left running it would import beside the next window.
+        F.Dispose()
+        Czekaj(Function() False, 3)
+        Assert.Equal(2, Ile)
     End Sub
 
     <Fact>
